@@ -26,7 +26,7 @@ Public Class ExportTests
             <plist version="1.0"><dict>
                 <key>Tracks</key><dict>
                     <key>1</key><dict><key>Track ID</key><integer>1</integer><key>Name</key><string>Song One</string>
-                        <key>Artist</key><string>Artist A</string><key>Album Artist</key><string>Band B</string>
+                        <key>Artist</key><string>Artist A</string><key>Album Artist</key><string>AC/DC</string>
                         <key>Album</key><string>Müller: Straße?</string><key>Disc Number</key><integer>2</integer>
                         <key>Disc Count</key><integer>2</integer><key>Track Number</key><integer>5</integer>
                         <key>Location</key><string><%= Source("one.mp3") %></string></dict>
@@ -45,12 +45,15 @@ Public Class ExportTests
                     <key>6</key><dict><key>Track ID</key><integer>6</integer><key>Name</key><string>Other</string>
                         <key>Artist</key><string>X</string><key>Album</key><string>Y</string>
                         <key>Location</key><string><%= Source("other.m4a") %></string></dict>
+                    <key>7</key><dict><key>Track ID</key><integer>7</integer><key>Name</key><string>Gone</string>
+                        <key>Location</key><string><%= New Uri(Path.Combine(Root, "gone.mp3")).AbsoluteUri %></string></dict>
                 </dict>
                 <key>Playlists</key><array>
-                    <dict><key>Name</key><string>Mix</string><key>Playlist Items</key><array>
+                    <dict><key>Name</key><string>Mix/Best</string><key>Playlist Items</key><array>
                         <dict><key>Track ID</key><integer>3</integer></dict>
                         <dict><key>Track ID</key><integer>4</integer></dict>
                         <dict><key>Track ID</key><integer>1</integer></dict>
+                        <dict><key>Track ID</key><integer>7</integer></dict>
                     </array></dict>
                     <dict><key>Name</key><string>Empty</string></dict>
                 </array>
@@ -96,12 +99,12 @@ Public Class ExportTests
     Public Sub XmlLibraryIsCopiedIntoArtistAlbumFoldersWithPlaylists()
         Export(XmlLibrary(), ExportFolder)
 
-        Assert.Equal({"All.m3u", "Band B/Mueller Strasse/2-05 - Song One.mp3", "Film/01 - Composer - Three.mp3",
-                      "Hits/03 - Guest - Two.mp3", "Mix.m3u"}, Written())
-        Assert.Equal("one.mp3", File.ReadAllText(Path.Combine(ExportFolder, "Band B/Mueller Strasse/2-05 - Song One.mp3")))
-        Assert.Equal({"Band B\Mueller Strasse\2-05 - Song One.mp3", "Hits\03 - Guest - Two.mp3",
+        Assert.Equal({"ACDC/Mueller Strasse/2-05 - Song One.mp3", "All.m3u", "Film/01 - Composer - Three.mp3",
+                      "Hits/03 - Guest - Two.mp3", "MixBest.m3u"}, Written())
+        Assert.Equal("one.mp3", File.ReadAllText(Path.Combine(ExportFolder, "ACDC/Mueller Strasse/2-05 - Song One.mp3")))
+        Assert.Equal({"ACDC\Mueller Strasse\2-05 - Song One.mp3", "Hits\03 - Guest - Two.mp3",
                       "Film\01 - Composer - Three.mp3"}, M3u("All.m3u"))
-        Assert.Equal({"Film\01 - Composer - Three.mp3", "Band B\Mueller Strasse\2-05 - Song One.mp3"}, M3u("Mix.m3u"))
+        Assert.Equal({"Film\01 - Composer - Three.mp3", "ACDC\Mueller Strasse\2-05 - Song One.mp3"}, M3u("MixBest.m3u"))
     End Sub
 
     <Fact>
@@ -125,8 +128,8 @@ Public Class ExportTests
         Export(XmlLibrary(), ExportFolder, IncludeDisabled:=True, OnlyMP3:=False, OneFolder:=True)
 
         Assert.Equal({"001 - Song One.mp3", "002 - Guest - Two.mp3", "003 - Composer - Three.mp3", "004 - Off.mp3",
-                      "005 - Other.m4a", "All.m3u", "Mix.m3u"}, Written())
-        Assert.Equal({"003 - Composer - Three.mp3", "004 - Off.mp3", "001 - Song One.mp3"}, M3u("Mix.m3u"))
+                      "005 - Other.m4a", "All.m3u", "MixBest.m3u"}, Written())
+        Assert.Equal({"003 - Composer - Three.mp3", "004 - Off.mp3", "001 - Song One.mp3"}, M3u("MixBest.m3u"))
     End Sub
 
     <Fact>
@@ -147,9 +150,11 @@ Public Class ExportTests
         Dim Replaced As String = Path.Combine(ExportFolder, "Film/01 - Composer - Three.mp3")
         File.WriteAllText(Kept, "TWO.MP3")
         File.WriteAllText(Replaced, "longer than the source")
+        File.Delete(Path.Combine(Root, "one.mp3"))
 
         Export(Library, ExportFolder)
 
+        Assert.Equal({"Hits\03 - Guest - Two.mp3", "Film\01 - Composer - Three.mp3"}, M3u("All.m3u"))
         Assert.Equal("TWO.MP3", File.ReadAllText(Kept))
         Assert.Equal("three.mp3", File.ReadAllText(Replaced))
     End Sub

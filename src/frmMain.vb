@@ -137,23 +137,23 @@ Public Class frmMain
                 Dim xmlPlaylistsNodes As XmlNodeList = xmlDoc.SelectNodes("plist/dict[key='Playlists']/array/dict")
                 ' Declared outside the playlist loop, so it keeps the previous playlist's last key
                 ' until a new key element is read.
-                Dim xmlKey2 As String = ""
+                Dim xmlPlaylistKey As String = ""
                 For Each xmlPlaylist As XmlNode In xmlPlaylistsNodes
                     Dim Playlist As New Playlist
-                    For Each xmlProperty2 As XmlNode In xmlPlaylist.ChildNodes
-                        Select Case xmlProperty2.Name
+                    For Each xmlPlaylistProperty As XmlNode In xmlPlaylist.ChildNodes
+                        Select Case xmlPlaylistProperty.Name
                             Case "key"
-                                xmlKey2 = xmlProperty2.InnerText
+                                xmlPlaylistKey = xmlPlaylistProperty.InnerText
 
                             Case "string"
-                                Select Case xmlKey2
+                                Select Case xmlPlaylistKey
                                     Case "Name"
-                                        Playlist.Name = xmlProperty2.InnerText
+                                        Playlist.Name = xmlPlaylistProperty.InnerText
                                 End Select
 
                             Case "array"
                                 ' Each entry dict holds the track ID as its first integer element.
-                                Dim xmlPlaylistSongNodes As XmlNodeList = xmlProperty2.SelectNodes("dict")
+                                Dim xmlPlaylistSongNodes As XmlNodeList = xmlPlaylistProperty.SelectNodes("dict")
                                 For Each xmlPlaylistSongNode As XmlNode In xmlPlaylistSongNodes
                                     Playlist.SongIDs.Add(Integer.Parse(xmlPlaylistSongNode.SelectSingleNode("integer").InnerText))
                                 Next

@@ -172,34 +172,34 @@ Public Class frmMain
                 Dim reader As New StreamReader(iTunesXMLFile)
                 Do While reader.EndOfStream = False
                     Dim line As String = reader.ReadLine
-                    Dim spline() As String = line.Split(vbTab)
+                    Dim fields() As String = line.Split(vbTab)
                     ' The header row starts with "Name". Columns used are 0 title, 1 artist, 3 album,
                     ' 5 genre, 8 disc, 9 disc count, 10 track and 26 location, so a row with fewer
                     ' than 27 fields throws. SongID stays 0 and no playlists are read, so only All.m3u
                     ' is written for text input.
-                    If spline(0) <> "Name" Then
+                    If fields(0) <> "Name" Then
                         Dim textSong As New Song
-                        textSong.Artist = spline(1)
-                        textSong.Title = spline(0)
-                        textSong.Album = spline(3)
+                        textSong.Artist = fields(1)
+                        textSong.Title = fields(0)
+                        textSong.Album = fields(3)
                         textSong.IsCompilation = False
-                        If spline(10) = "" Then
+                        If fields(10) = "" Then
                             textSong.TrackNumber = 0
                         Else
-                            textSong.TrackNumber = CInt(spline(10))
+                            textSong.TrackNumber = CInt(fields(10))
                         End If
-                        If spline(8) = "" Then
+                        If fields(8) = "" Then
                             textSong.DiscNumber = 1
                         Else
-                            textSong.DiscNumber = CInt(spline(8))
+                            textSong.DiscNumber = CInt(fields(8))
                         End If
-                        If spline(9) = "" Then
+                        If fields(9) = "" Then
                             textSong.DiscCount = 1
                         Else
-                            textSong.DiscCount = CInt(spline(9))
+                            textSong.DiscCount = CInt(fields(9))
                         End If
-                        textSong.Location = spline(26)
-                        textSong.Genre = spline(5)
+                        textSong.Location = fields(26)
+                        textSong.Genre = fields(5)
                         textSong.IsDisabled = False
                         Songs.Add(textSong)
                     End If

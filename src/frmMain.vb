@@ -378,9 +378,9 @@ Public Class frmMain
 
         ' Each character is replaced by exactly one "_", so the length and the index stay valid.
         For i = 0 To NewPath.Length - 1
-            Dim temp As String = NewPath.Substring(i, 1)
-            If Asc(temp) > 127 Then
-                NewPath = NewPath.Replace(temp, "_")
+            Dim character As String = NewPath.Substring(i, 1)
+            If Asc(character) > 127 Then
+                NewPath = NewPath.Replace(character, "_")
             End If
         Next
 

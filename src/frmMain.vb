@@ -388,8 +388,8 @@ Public Class frmMain
     End Function
 
     Private Sub btBrowseITunesXML_Click(sender As System.Object, e As System.EventArgs) Handles btBrowseITunesXML.Click
-        Dim tempFile As New OpenFileDialog
-        With tempFile
+        Dim fileDialog As New OpenFileDialog
+        With fileDialog
             .DefaultExt = "xml"
             .Filter = "XML|*.xml|Text Files|*.txt|All Files|*.*"
             If .ShowDialog = Windows.Forms.DialogResult.OK Then
@@ -399,9 +399,9 @@ Public Class frmMain
     End Sub
 
     Private Sub btBrowseExportFolder_Click(sender As System.Object, e As System.EventArgs) Handles btBrowseExportFolder.Click
-        Dim tempFile As New FolderBrowserDialog
-        If tempFile.ShowDialog = Windows.Forms.DialogResult.OK Then
-            textExportFolder.Text = tempFile.SelectedPath
+        Dim folderDialog As New FolderBrowserDialog
+        If folderDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
+            textExportFolder.Text = folderDialog.SelectedPath
         End If
     End Sub
 End Class
